@@ -1,4 +1,4 @@
-Partial Class CSSD_BlockCssdSlot
+Partial Public Class CSSD_BlockCssdSlot
 
     '''<summary>
     '''ScriptManager2 control.

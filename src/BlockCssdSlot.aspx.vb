@@ -105,8 +105,6 @@ Partial Class CSSD_BlockCssdSlot
                 End If
             End If
 
-            cmbSlotTimeTo.Items.Clear()
-
             datatable = objCssdBll.GetScheduleForMachine(sEquipment, dtServerdate, dtServerdate, Session("HoCode"))
             datatable1 = objCssdBll.GetAppointmentForCSSDMachine(sEquipment, dtServerdate, dtServerdate)
             ObjApproveDt = objCssdBll.GetAppSlotBlockingForMachine(sEquipment, dtServerdate, dtServerdate)
