@@ -2,7 +2,7 @@
 # Starts the site on http://127.0.0.1:8080/: installs what it needs, builds, loads the database, starts the host.
 set -e
 cd "$(dirname "$0")"
-if ! command -v fastcgi-mono-server4 nginx mariadb >/dev/null || [ "$(command -v fastcgi-mono-server4 nginx mariadb | wc -l)" != 3 ]; then
+if ! command -v fastcgi-mono-server4 >/dev/null || ! command -v nginx >/dev/null || ! command -v mariadb >/dev/null; then
     apt-get update -q
     DEBIAN_FRONTEND=noninteractive apt-get install -y -q mono-fastcgi-server4 nginx-light mariadb-server
 fi
