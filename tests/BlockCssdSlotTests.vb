@@ -8,8 +8,9 @@ Public Class BlockCssdSlotTests
 
     ' Empties the day of cycles and blocks and returns it.
     Private Shared Function NewDay(ByVal nDay As Integer) As Date
-        Query("DELETE FROM EQ_BLOCK WHERE BLOCK_DATE = @p0; DELETE FROM CSSD_CYCLE WHERE CSC_DATE = @p0", New Date(2030, 1, nDay))
-        Return New Date(2030, 1, nDay)
+        Dim dtDay As New Date(2030, 1, nDay)
+        Query("DELETE FROM EQ_BLOCK WHERE BLOCK_DATE = @p0; DELETE FROM CSSD_CYCLE WHERE CSC_DATE = @p0", dtDay)
+        Return dtDay
     End Function
 
     Private Shared Function Query(ByVal sSql As String, ByVal ParamArray arrValues() As Object) As DataTable
@@ -28,6 +29,11 @@ Public Class BlockCssdSlotTests
         Return CInt(Query("INSERT INTO EQ_BLOCK (EQ_CODE, EQ_TYPE_CODE, BLOCK_DATE, FROM_TIME, TO_TIME, REMARKS, BLOCK_CANCEL, BLOCK_USER) " &
                           "VALUES ('AUTO1', 'STEAM', @p0, @p1, @p2, 'Leak test', @p3, 'TEST'); SELECT LAST_INSERT_ID()", dtDay, sFrom, sTo, sCancel).Rows(0)(0))
     End Function
+
+    ' Books a cycle of AUTO1 from 10:00 to 10:30.
+    Private Shared Sub AddCycle(ByVal dtDay As Date, ByVal sCancel As String)
+        Query("INSERT INTO CSSD_CYCLE (EQ_CODE, CSC_DATE, FROM_TIME, TO_TIME, CSC_CANCELLED) VALUES ('AUTO1', @p0, '10:00', '10:30', @p1)", dtDay, sCancel)
+    End Sub
 
     ' Signs in through the stand-in, opens the dialog on the day at sTime and returns the offered end times.
     Private Function Open(ByVal dtDay As Date, ByVal sTime As String, ByVal sAE As String, Optional ByVal nAppSerial As Integer = 0, Optional ByVal sHoCode As String = "HO1") As String
@@ -78,7 +84,7 @@ Public Class BlockCssdSlotTests
     Public Sub UnblockSlot()
         Dim dtDay As Date = NewDay(3)
         Dim nBlock As Integer = AddBlock(dtDay, "09:00", "10:00", "N")
-        Query("INSERT INTO CSSD_CYCLE (EQ_CODE, CSC_DATE, FROM_TIME, TO_TIME) VALUES ('AUTO1', @p0, '10:00', '10:30')", dtDay)
+        AddCycle(dtDay, "N")
         Assert.StartsWith("10:00", Open(dtDay, "09:00-09:30", "U", nBlock))
         Assert.Contains(">Leak test</textarea>", sPage)
         Assert.Contains("value=""Unblock Slot""", sPage)
@@ -105,7 +111,7 @@ Public Class BlockCssdSlotTests
         If bBlock Then
             AddBlock(dtDay, "10:00", "10:30", sCancel)
         Else
-            Query("INSERT INTO CSSD_CYCLE (EQ_CODE, CSC_DATE, FROM_TIME, TO_TIME, CSC_CANCELLED) VALUES ('AUTO1', @p0, '10:00', '10:30', @p1)", dtDay, sCancel)
+            AddCycle(dtDay, sCancel)
         End If
         Assert.Equal(sEndTimes, Open(dtDay, "09:00-09:30", "B"))
     End Sub
