@@ -240,6 +240,7 @@ Partial Class CSSD_BlockCssdSlot
                 objRet = ObjCssdBll.CreateBlockAppnmnt(objRadiologyAppomntDto)
                 If TypeOf objRet Is String Then
                     ShowMessage(objRet.ToString())
+                    btnSaveAppointment.Disabled = False
                 Else
                     btnSaveAppointment.Disabled = False
                     RunScript("window.parent.$('#AppointmentDiv').dialog('close');")
@@ -254,6 +255,7 @@ Partial Class CSSD_BlockCssdSlot
         Catch ex As Exception
             objgenfun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
             ShowMessage(ex.Message)
+            btnSaveAppointment.Disabled = False
         End Try
     End Sub
 
@@ -262,7 +264,7 @@ Partial Class CSSD_BlockCssdSlot
     End Sub
 
     Private Sub ShowMessage(ByVal sMessage As String, Optional bAutoHide As Boolean = True)
-        Dim sTemp As String = "$('#divMessage').html('" & sMessage & "');" & "" +
+        Dim sTemp As String = "$('#divMessage').html('" & HttpUtility.JavaScriptStringEncode(sMessage) & "');" & "" +
             "$('#divMessage').show();"
         If bAutoHide = True Then
             sTemp = sTemp & "$('#divMessage').delay(6000).fadeOut('slow');"

@@ -77,6 +77,8 @@ Public Class BlockCssdSlotTests
         Dim dtDay As Date = NewDay(2)
         Open(dtDay, "09:00-09:30", "B")
         Assert.Contains("Reason should be Given.", Post("btnSaveAppointment", "10:00", " "))
+        ' A reason longer than REMARKS fails to store: its message keeps the script whole.
+        Assert.Contains("html('Data too long for column \u0027REMARKS\u0027 at row 1');", Post("btnSaveAppointment", "10:00", New String("x"c, 501)))
         Assert.Equal(0, Query("SELECT * FROM EQ_BLOCK WHERE BLOCK_DATE = @p0", dtDay).Rows.Count)
     End Sub
 
