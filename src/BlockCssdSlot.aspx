@@ -6,12 +6,13 @@
     <script src="/node_modules/jquery/dist/jquery.min.js"></script>
 </head>
 <body>
+    <!-- before the form, so that a message's script in the form finds it on the first load too -->
+    <div id="divMessage" runat="server" style="display: none"></div>
     <form id="NewAppointment" runat="server">
         <asp:ScriptManager ID="ScriptManager2" runat="server" />
         <asp:UpdateProgress ID="divLoadMessage" runat="server">
             <ProgressTemplate>Please wait...</ProgressTemplate>
         </asp:UpdateProgress>
-        <div id="divMessage" runat="server" style="display: none"></div>
         <div id="AppContentDiv" runat="server">
             <asp:UpdatePanel ID="UpdatePanel2" runat="server">
                 <ContentTemplate>

@@ -27,6 +27,7 @@ Partial Class CSSD_BlockCssdSlot
             Dim dtTime, dtBegin As Date
             Dim sBegin As String
             Dim dtBlockTo As Date
+            Dim objRet As Object = Nothing
 
             cmbSlotTimeTo.Items.Clear()
 
@@ -51,7 +52,7 @@ Partial Class CSSD_BlockCssdSlot
                 cmbSlotTimeTo.Enabled = True
                 objCriteria.Clear()
                 objCriteria.Add("ScheduleCode", "=", Request("Schedule"), "")
-                FillFreeSlots((Request("Date")), Request("Equipment"), sToTime, Request("AE"))
+                objRet = FillFreeSlots((Request("Date")), Request("Equipment"), sToTime, Request("AE"))
 
             ElseIf txtAE.Value = "U" Then
                 sCriteria = "EQ_BLOCK_NO ='" + Replace(Request("AppSerial"), "'", "''") + "'"
@@ -62,7 +63,10 @@ Partial Class CSSD_BlockCssdSlot
                 Call objGenfun.ConvertToDate(objDataTable.Rows(0)("EQ_BLOCKTOTIME"), dtBlockTo, "dd/MM/yyyy hh:mm:ss tt")
                 cmbSlotTimeTo.Items.Add(dtBlockTo.ToString("HH:mm"))
                 cmbSlotTimeTo.Enabled = False
-                FillFreeSlots((Request("Date")), Request("Equipment"), sToTime, Request("AE"), CType(Request("AppSerial"), Long))
+                objRet = FillFreeSlots((Request("Date")), Request("Equipment"), sToTime, Request("AE"), CType(Request("AppSerial"), Long))
+            End If
+            If TypeOf objRet Is String Then
+                ShowMessage(objRet.ToString(), False)
             End If
 
             If cmbSlotTimeTo.SelectedIndex >= 0 Then
