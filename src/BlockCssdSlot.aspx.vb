@@ -24,7 +24,7 @@ Partial Class CSSD_BlockCssdSlot
 
             Dim sFromTime, sToTime, sCriteria As String
             Dim arrTime() As String
-            Dim dtTime, dtBegin As Date
+            Dim dtFrom, dtTo As Date
             Dim sBegin As String
             Dim dtBlockTo As Date
             Dim objRet As Object = Nothing
@@ -33,13 +33,13 @@ Partial Class CSSD_BlockCssdSlot
 
             sBegin = Request("Time").Trim
             arrTime = sBegin.Split("-"c)
-            sToTime = arrTime(0)
-            sFromTime = arrTime(1)
+            sFromTime = arrTime(0)
+            sToTime = arrTime(1)
 
             objDataTable = objCssdBll.RetrieveEquipDt(Request("Equipment").Trim())
 
             lblAppDate.InnerText = Request("Date")
-            lblAppStartTime.InnerText = sToTime
+            lblAppStartTime.InnerText = sFromTime
             lblAppDocName.InnerHtml = StrConv(CType(objDataTable.Rows(0)("EQ_NAME"), String), VbStrConv.ProperCase)
             HidEQTypeCode.Value = CType(objDataTable.Rows(0)("EQ_TYPE_CODE"), String)
             lblAppDuration.InnerHtml = ""
@@ -52,7 +52,7 @@ Partial Class CSSD_BlockCssdSlot
                 cmbSlotTimeTo.Enabled = True
                 objCriteria.Clear()
                 objCriteria.Add("ScheduleCode", "=", Request("Schedule"), "")
-                objRet = FillFreeSlots((Request("Date")), Request("Equipment"), sToTime, Request("AE"))
+                objRet = FillFreeSlots((Request("Date")), Request("Equipment"), sFromTime, Request("AE"))
 
             ElseIf txtAE.Value = "U" Then
                 sCriteria = "EQ_BLOCK_NO ='" + Replace(Request("AppSerial"), "'", "''") + "'"
@@ -63,16 +63,16 @@ Partial Class CSSD_BlockCssdSlot
                 Call objGenfun.ConvertToDate(objDataTable.Rows(0)("EQ_BLOCKTOTIME"), dtBlockTo, "dd/MM/yyyy hh:mm:ss tt")
                 cmbSlotTimeTo.Items.Add(dtBlockTo.ToString("HH:mm"))
                 cmbSlotTimeTo.Enabled = False
-                objRet = FillFreeSlots((Request("Date")), Request("Equipment"), sToTime, Request("AE"), CType(Request("AppSerial"), Long))
+                objRet = FillFreeSlots((Request("Date")), Request("Equipment"), sFromTime, Request("AE"), CType(Request("AppSerial"), Long))
             End If
             If TypeOf objRet Is String Then
                 ShowMessage(objRet.ToString(), False)
             End If
 
             If cmbSlotTimeTo.SelectedIndex >= 0 Then
-                Call objGenfun.ConvertToTime(sToTime, dtTime, "HH:mm")
-                Call objGenfun.ConvertToTime(cmbSlotTimeTo.SelectedItem.ToString(), dtBegin, "HH:mm")
-                lblAppDuration.InnerHtml = DateDiff(DateInterval.Minute, dtTime, dtBegin) & " Minutes"
+                Call objGenfun.ConvertToTime(sFromTime, dtFrom, "HH:mm")
+                Call objGenfun.ConvertToTime(cmbSlotTimeTo.SelectedItem.ToString(), dtTo, "HH:mm")
+                lblAppDuration.InnerHtml = DateDiff(DateInterval.Minute, dtFrom, dtTo) & " Minutes"
             End If
             txtRemarks.Focus()
         End If
