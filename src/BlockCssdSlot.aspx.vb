@@ -83,10 +83,10 @@ Partial Class CSSD_BlockCssdSlot
         Dim objschedulebll As New ScheduleBLL()
         Dim objCssdBll As New CssdBLL()
         Dim objAppBll As New AppointmentBLL()
-        Dim datatable As New DataTable()
-        Dim datatable1 As New DataTable()
+        Dim objScheduleDt As New DataTable()
+        Dim objCycleDt As New DataTable()
         Dim ObjBlockBLL As New AppBlockBLL()
-        Dim ObjApproveDt As New DataTable()
+        Dim objBlockDt As New DataTable()
         Dim dtServerdate As Date
         Dim dtFrom As Date
         Dim sSelection As String
@@ -95,8 +95,8 @@ Partial Class CSSD_BlockCssdSlot
         Dim bEndLoop As Boolean
         Dim arrTimes As New List(Of String)()
         Dim dRow As DataRow
-        Dim objdatarow As DataRow()
-        Dim objdatarow1 As DataRow()
+        Dim objCycleRows As DataRow()
+        Dim objBlockRows As DataRow()
 
         Try
             sStartTime = sStartTime.Substring(0, 5)
@@ -109,11 +109,11 @@ Partial Class CSSD_BlockCssdSlot
                 End If
             End If
 
-            datatable = objCssdBll.GetScheduleForMachine(sEquipment, dtServerdate, dtServerdate, Session("HoCode"))
-            datatable1 = objCssdBll.GetAppointmentForCSSDMachine(sEquipment, dtServerdate, dtServerdate)
-            ObjApproveDt = objCssdBll.GetAppSlotBlockingForMachine(sEquipment, dtServerdate, dtServerdate)
+            objScheduleDt = objCssdBll.GetScheduleForMachine(sEquipment, dtServerdate, dtServerdate, Session("HoCode"))
+            objCycleDt = objCssdBll.GetAppointmentForCSSDMachine(sEquipment, dtServerdate, dtServerdate)
+            objBlockDt = objCssdBll.GetAppSlotBlockingForMachine(sEquipment, dtServerdate, dtServerdate)
 
-            For Each dRow In datatable.Rows
+            For Each dRow In objScheduleDt.Rows
                 dtFrom = (CType(dRow("FromTime"), Date))
 
                 While (dtFrom <= dRow("ToTime"))
@@ -129,9 +129,9 @@ Partial Class CSSD_BlockCssdSlot
                         sSelection = sSelection & Val(dtFrom.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture)) & " < [ApBk_AppNTo] "
                         sSelection = sSelection + " and [BLOCK_CANCEL]='N' "
 
-                        objdatarow1 = ObjApproveDt.Select(sSelection)
+                        objBlockRows = objBlockDt.Select(sSelection)
 
-                        If objdatarow1.Count > 0 Then        '- If found the slot is blocked already, terminate search if beyond starting time
+                        If objBlockRows.Count > 0 Then        '- If found the slot is blocked already, terminate search if beyond starting time
                             If bFound Then
                                 bEndLoop = True
                                 Exit While
@@ -142,9 +142,9 @@ Partial Class CSSD_BlockCssdSlot
                             sSelection = sSelection & Val(dtFrom.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture)) & " < [ApBk_AppNTo] "
                             sSelection = sSelection + " and [CSC_CANCELLED]='N' "
 
-                            objdatarow = datatable1.Select(sSelection)
+                            objCycleRows = objCycleDt.Select(sSelection)
 
-                            If objdatarow.Count > 0 Then    '- If found already booked, terminate search if beyond starting time
+                            If objCycleRows.Count > 0 Then    '- If found already booked, terminate search if beyond starting time
                                 If bFound Then
                                     bEndLoop = True
                                     Exit While
