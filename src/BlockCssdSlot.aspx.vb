@@ -40,8 +40,8 @@ Partial Class CSSD_BlockCssdSlot
 
             lblAppDate.InnerText = Request("Date")
             lblAppStartTime.InnerText = sFromTime
-            lblAppDocName.InnerHtml = StrConv(CType(objDataTable.Rows(0)("EQ_NAME"), String), VbStrConv.ProperCase)
-            HidEQTypeCode.Value = CType(objDataTable.Rows(0)("EQ_TYPE_CODE"), String)
+            lblAppDocName.InnerHtml = StrConv(objDataTable.Rows(0)("EQ_NAME"), VbStrConv.ProperCase)
+            HidEQTypeCode.Value = objDataTable.Rows(0)("EQ_TYPE_CODE")
             lblAppDuration.InnerHtml = ""
             txtAE.Value = Request("AE")
 
@@ -52,7 +52,7 @@ Partial Class CSSD_BlockCssdSlot
                 cmbSlotTimeTo.Enabled = True
                 objCriteria.Clear()
                 objCriteria.Add("ScheduleCode", "=", Request("Schedule"), "")
-                objRet = FillFreeSlots((Request("Date")), Request("Equipment"), sFromTime, Request("AE"))
+                objRet = FillFreeSlots(Request("Date"), Request("Equipment"), sFromTime, Request("AE"))
 
             ElseIf txtAE.Value = "U" Then
                 sCriteria = "EQ_BLOCK_NO ='" + Replace(Request("AppSerial"), "'", "''") + "'"
@@ -63,7 +63,7 @@ Partial Class CSSD_BlockCssdSlot
                 Call objGenfun.ConvertToDate(objDataTable.Rows(0)("EQ_BLOCKTOTIME"), dtBlockTo, "dd/MM/yyyy hh:mm:ss tt")
                 cmbSlotTimeTo.Items.Add(dtBlockTo.ToString("HH:mm"))
                 cmbSlotTimeTo.Enabled = False
-                objRet = FillFreeSlots((Request("Date")), Request("Equipment"), sFromTime, Request("AE"), CType(Request("AppSerial"), Long))
+                objRet = FillFreeSlots(Request("Date"), Request("Equipment"), sFromTime, Request("AE"), Request("AppSerial"))
             End If
             If TypeOf objRet Is String Then
                 ShowMessage(objRet.ToString(), False)
@@ -114,7 +114,7 @@ Partial Class CSSD_BlockCssdSlot
             objBlockDt = objCssdBll.GetAppSlotBlockingForMachine(sEquipment, dtServerdate, dtServerdate)
 
             For Each dRow In objScheduleDt.Rows
-                dtFrom = (CType(dRow("FromTime"), Date))
+                dtFrom = dRow("FromTime")
 
                 While (dtFrom <= dRow("ToTime"))
                     sSelection = ""
@@ -238,7 +238,6 @@ Partial Class CSSD_BlockCssdSlot
             objRadiologyAppomntDto.EQBLK_User = Session("UserCode")
             objRadiologyAppomntDto.EQ_Code = Request("Equipment")
             objRadiologyAppomntDto.EQ_TypeCode = HidEQTypeCode.Value.Trim
-            objRet = New Object
 
             If btnSaveAppointment.Value.ToUpper() = "BLOCK SLOT" Then
                 objRet = ObjCssdBll.CreateBlockAppnmnt(objRadiologyAppomntDto)
@@ -250,7 +249,7 @@ Partial Class CSSD_BlockCssdSlot
                     RunScript("window.parent.$('#AppointmentDiv').dialog('close');")
                 End If
             Else
-                objRadiologyAppomntDto.EQBLK_No = CType(txtAPBLK_NO.Value, Integer)
+                objRadiologyAppomntDto.EQBLK_No = txtAPBLK_NO.Value
                 ObjCssdBll.CancelBlockApp(objRadiologyAppomntDto)
                 btnSaveAppointment.Disabled = False
                 RunScript("window.parent.$('#AppointmentDiv').dialog('close');")
@@ -264,15 +263,15 @@ Partial Class CSSD_BlockCssdSlot
     End Sub
 
     Private Sub RunScript(Script As String)
-        ScriptManager.RegisterClientScriptBlock(Me, Me.[GetType](), "Message", Script, True)
+        ScriptManager.RegisterClientScriptBlock(Me, Me.GetType(), "Message", Script, True)
     End Sub
 
     Private Sub ShowMessage(ByVal sMessage As String, Optional bAutoHide As Boolean = True)
-        Dim sTemp As String = "$('#divMessage').html('" & HttpUtility.JavaScriptStringEncode(sMessage) & "');" & "" +
+        Dim sTemp As String = "$('#divMessage').html('" & HttpUtility.JavaScriptStringEncode(sMessage) & "');" &
             "$('#divMessage').show();"
         If bAutoHide = True Then
             sTemp = sTemp & "$('#divMessage').delay(6000).fadeOut('slow');"
         End If
-        ScriptManager.RegisterClientScriptBlock(Me, Me.[GetType](), DateTime.Now.ToString("yyyyMMddHHmmss"), sTemp, True)
+        ScriptManager.RegisterClientScriptBlock(Me, Me.GetType(), DateTime.Now.ToString("yyyyMMddHHmmss"), sTemp, True)
     End Sub
 End Class
